@@ -283,6 +283,29 @@ End Class
     ''' </summary>
     Public Class xcPropertySorter
         Inherits System.ComponentModel.ExpandableObjectConverter
+        Public Overloads Overrides Function GetPropertiesSupported(ByVal context As ITypeDescriptorContext) As Boolean
+            Return True
+        End Function
+        ''' <summary>
+        ''' Properties that carry a PropertyOrderAttribute come first, in its order; any others follow
+        ''' by name.
+        ''' </summary>
+        Public Overloads Overrides Function GetProperties(ByVal context As ITypeDescriptorContext, ByVal value As Object, ByVal attributes() As Attribute) As PropertyDescriptorCollection
+            Dim pdc As PropertyDescriptorCollection = TypeDescriptor.GetProperties(value, attributes)
+            Dim orderedProperties As New ArrayList
+            For Each pd As PropertyDescriptor In pdc
+                Dim orderAttribute As PropertyOrderAttribute = pd.Attributes(GetType(PropertyOrderAttribute))
+                If orderAttribute IsNot Nothing Then
+                    orderedProperties.Add(New PropertyOrderPair(pd.Name, orderAttribute.Order))
+                End If
+            Next
+            orderedProperties.Sort()
+            Dim propertyNames As New ArrayList
+            For Each pop As PropertyOrderPair In orderedProperties
+                propertyNames.Add(pop.Name)
+            Next
+            Return pdc.Sort(CType(propertyNames.ToArray(GetType(String)), String()))
+        End Function
     End Class
     Partial Public Class PropertyOrderPair
         Implements System.IComparable
