@@ -191,11 +191,11 @@ Imports Microsoft.Win32
             'xml 文件保存
             xdoc.Save(targetDir & "\formInfo.xml")
             '注册Com dll
-            Shell(targetDir & "RegAsm.exe hdMainExcel.dll /tlb /codebase", AppWinStyle.Hide, True)
-            Shell(targetDir & "RegAsm.exe hdFunction.dll /tlb /codebase", AppWinStyle.Hide, True)
-            Shell(targetDir & "RegAsm.exe hdPriceExcel.dll /tlb /codebase", AppWinStyle.Hide, True)
-            Shell(targetDir & "RegAsm.exe NewComyh.dll /tlb /codebase", AppWinStyle.Hide, True)
-            Shell(targetDir & "RegAsm.exe xldView.dll /tlb /codebase", AppWinStyle.Hide, True)
+            Shell(Chr(34) & targetDir & "RegAsm.exe" & Chr(34) & " " & Chr(34) & targetDir & "hdMainExcel.dll" & Chr(34) & " /tlb /codebase", AppWinStyle.Hide, True)
+            Shell(Chr(34) & targetDir & "RegAsm.exe" & Chr(34) & " " & Chr(34) & targetDir & "hdFunction.dll" & Chr(34) & " /tlb /codebase", AppWinStyle.Hide, True)
+            Shell(Chr(34) & targetDir & "RegAsm.exe" & Chr(34) & " " & Chr(34) & targetDir & "hdPriceExcel.dll" & Chr(34) & " /tlb /codebase", AppWinStyle.Hide, True)
+            Shell(Chr(34) & targetDir & "RegAsm.exe" & Chr(34) & " " & Chr(34) & targetDir & "NewComyh.dll" & Chr(34) & " /tlb /codebase", AppWinStyle.Hide, True)
+            Shell(Chr(34) & targetDir & "RegAsm.exe" & Chr(34) & " " & Chr(34) & targetDir & "xldView.dll" & Chr(34) & " /tlb /codebase", AppWinStyle.Hide, True)
             '创建快捷方式 
             Dim WinScript As IWshRuntimeLibrary.WshShell
             WinScript = New IWshRuntimeLibrary.WshShell
@@ -332,11 +332,11 @@ Imports Microsoft.Win32
                 End If
             End If
             'UnReg Com dll
-            Shell(targetDir & "RegAsm.exe hdMainExcel.dll /u /tlb /codebase", AppWinStyle.Hide, True)
-            Shell(targetDir & "RegAsm.exe hdFunction.dll /u /tlb /codebase", AppWinStyle.Hide, True)
-            Shell(targetDir & "RegAsm.exe hdPriceExcel.dll /u /tlb /codebase", AppWinStyle.Hide, True)
-            Shell(targetDir & "RegAsm.exe NewComyh.dll /u /tlb /codebase", AppWinStyle.Hide, True)
-            Shell(targetDir & "RegAsm.exe xldView.dll /u /tlb /codebase", AppWinStyle.Hide, True)
+            Shell(Chr(34) & targetDir & "RegAsm.exe" & Chr(34) & " " & Chr(34) & targetDir & "hdMainExcel.dll" & Chr(34) & " /u /tlb /codebase", AppWinStyle.Hide, True)
+            Shell(Chr(34) & targetDir & "RegAsm.exe" & Chr(34) & " " & Chr(34) & targetDir & "hdFunction.dll" & Chr(34) & " /u /tlb /codebase", AppWinStyle.Hide, True)
+            Shell(Chr(34) & targetDir & "RegAsm.exe" & Chr(34) & " " & Chr(34) & targetDir & "hdPriceExcel.dll" & Chr(34) & " /u /tlb /codebase", AppWinStyle.Hide, True)
+            Shell(Chr(34) & targetDir & "RegAsm.exe" & Chr(34) & " " & Chr(34) & targetDir & "NewComyh.dll" & Chr(34) & " /u /tlb /codebase", AppWinStyle.Hide, True)
+            Shell(Chr(34) & targetDir & "RegAsm.exe" & Chr(34) & " " & Chr(34) & targetDir & "xldView.dll" & Chr(34) & " /u /tlb /codebase", AppWinStyle.Hide, True)
             If File.Exists(targetDir & "hdMainExcel.tlb") Then
                 File.Delete(targetDir & "hdMainExcel.tlb")
             End If

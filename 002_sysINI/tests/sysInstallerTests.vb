@@ -12,9 +12,8 @@ Public Class sysInstallerTests
     Implements IDisposable
 
     Private ReadOnly outputDir As String = AppDomain.CurrentDomain.BaseDirectory
-    Private ReadOnly startDir As String = Environment.CurrentDirectory
     Private ReadOnly rootDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-    Private ReadOnly targetDir As String = rootDir & "/target/"
+    Private ReadOnly targetDir As String = rootDir & "/program files/target/"
     Private ReadOnly excelDir As String = rootDir & "/excel12/"
     Private ReadOnly desktopDir As String = rootDir & "/desktop/"
 
@@ -31,12 +30,9 @@ Public Class sysInstallerTests
         ' With no display a message box raises instead of waiting, so the Start-menu step, which
         ' Mono can't do, ends the install at once.
         Environment.SetEnvironmentVariable("DISPLAY", Nothing)
-        ' RegAsm gets bare dll names, so the install runs from its folder.
-        Environment.CurrentDirectory = targetDir
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Environment.CurrentDirectory = startDir
         For Each version As String In New String() {"12.0", "14.0"}
             Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\Office\" & version, False)
             Registry.CurrentUser.DeleteSubKeyTree("Software\Microsoft\Office\" & version, False)

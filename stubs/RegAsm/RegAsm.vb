@@ -15,7 +15,8 @@ Module RegAsm
                 Case "/tlb"
                     typeLibrary = True
                 Case Else
-                    If Not arg.StartsWith("/") Then assemblyPath = arg
+                    ' On Linux a path starts with / too, but an option holds no other /.
+                    If Not arg.StartsWith("/") OrElse arg.IndexOf("/"c, 1) > 0 Then assemblyPath = arg
             End Select
         Next
         If assemblyPath Is Nothing OrElse Not File.Exists(assemblyPath) Then
