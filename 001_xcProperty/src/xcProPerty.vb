@@ -240,6 +240,7 @@ Public Property maT() As Double
             _maFa = .maFa
             _maBh = .maBh
             _maE = .maE
+            _ver = .Ver
         End With
     End Sub
     ''' <summary>
