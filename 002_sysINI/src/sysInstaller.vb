@@ -55,8 +55,7 @@ Imports Microsoft.Win32
         Dim targetExcel2007Path As String = getExcel2007Path()
         Dim targetExcel2010Path As String = getExcel2010Path()
         ' Any exception in this block skips every later step (settings files, COM registration,
-        ' shortcuts) and is only shown in a message box. It is not rethrown, so the installer
-        ' carries on without rolling back.
+        ' shortcuts); it is shown in a message box and rethrown, so the install fails.
         Try
             '配置文件
             If targetExcel2003Path.Length > 0 AndAlso Directory.Exists(targetExcel2003Path) Then
@@ -239,6 +238,7 @@ Imports Microsoft.Win32
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, "安装提示")
+            Throw
         End Try
     End Sub
     Private Sub sysInstaller_BeforeUninstall(ByVal sender As System.Object, ByVal e As System.Configuration.Install.InstallEventArgs) Handles MyBase.BeforeUninstall
