@@ -198,43 +198,43 @@ Imports Microsoft.Win32
             '创建快捷方式 
             Dim WinScript As IWshRuntimeLibrary.WshShell
             WinScript = New IWshRuntimeLibrary.WshShell
-            Dim MyShourcut As IWshRuntimeLibrary.IWshShortcut
+            Dim MyShortcut As IWshRuntimeLibrary.IWshShortcut
             ' Uninstall deletes these shortcuts by the same path strings, so the names here and
             ' there must stay in step.
-            MyShourcut = WinScript.CreateShortcut(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory) & "\\门窗设计For Excel V9.lnk")
-            MyShourcut.TargetPath = targetDir & "mcsj.exe"
-            MyShourcut.WorkingDirectory = targetDir
+            MyShortcut = WinScript.CreateShortcut(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory) & "\\门窗设计For Excel V9.lnk")
+            MyShortcut.TargetPath = targetDir & "mcsj.exe"
+            MyShortcut.WorkingDirectory = targetDir
             ' 1 opens the target in a normal window.
-            MyShourcut.WindowStyle = 1
-            MyShourcut.Description = ""
-            MyShourcut.IconLocation = targetDir & "mcsj.exe"
-            MyShourcut.Save()
-            MyShourcut = WinScript.CreateShortcut(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory) & "\\门窗设计WindowsDesign V9.lnk")
-            MyShourcut.TargetPath = targetDir & "WindowsDesign.exe"
-            MyShourcut.WorkingDirectory = targetDir
-            MyShourcut.WindowStyle = 1
-            MyShourcut.Description = ""
-            MyShourcut.IconLocation = targetDir & "WindowsDesign.exe"
-            MyShourcut.Save()
+            MyShortcut.WindowStyle = 1
+            MyShortcut.Description = ""
+            MyShortcut.IconLocation = targetDir & "mcsj.exe"
+            MyShortcut.Save()
+            MyShortcut = WinScript.CreateShortcut(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory) & "\\门窗设计WindowsDesign V9.lnk")
+            MyShortcut.TargetPath = targetDir & "WindowsDesign.exe"
+            MyShortcut.WorkingDirectory = targetDir
+            MyShortcut.WindowStyle = 1
+            MyShortcut.Description = ""
+            MyShortcut.IconLocation = targetDir & "WindowsDesign.exe"
+            MyShortcut.Save()
 
             ' The folder must exist before the shortcuts inside it are saved.
             If System.IO.Directory.Exists(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Programs) & "\\门窗设计For Excel V9") = False Then
                 System.IO.Directory.CreateDirectory(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Programs) & "\\门窗设计For Excel V9")
             End If
-            MyShourcut = WinScript.CreateShortcut(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Programs) & "\\门窗设计For Excel V9\\门窗设计For Excel V9.lnk")
-            MyShourcut.TargetPath = targetDir & "mcsj.exe"
-            MyShourcut.WorkingDirectory = targetDir
-            MyShourcut.WindowStyle = 1
-            MyShourcut.Description = ""
-            MyShourcut.IconLocation = targetDir & "mcsj.exe"
-            MyShourcut.Save()
-            MyShourcut = WinScript.CreateShortcut(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Programs) & "\\门窗设计For Excel V9\\门窗设计WindowsDesign V9.lnk")
-            MyShourcut.TargetPath = targetDir & "WindowsDesign.exe"
-            MyShourcut.WorkingDirectory = targetDir
-            MyShourcut.WindowStyle = 1
-            MyShourcut.Description = ""
-            MyShourcut.IconLocation = targetDir & "WindowsDesign.exe"
-            MyShourcut.Save()
+            MyShortcut = WinScript.CreateShortcut(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Programs) & "\\门窗设计For Excel V9\\门窗设计For Excel V9.lnk")
+            MyShortcut.TargetPath = targetDir & "mcsj.exe"
+            MyShortcut.WorkingDirectory = targetDir
+            MyShortcut.WindowStyle = 1
+            MyShortcut.Description = ""
+            MyShortcut.IconLocation = targetDir & "mcsj.exe"
+            MyShortcut.Save()
+            MyShortcut = WinScript.CreateShortcut(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Programs) & "\\门窗设计For Excel V9\\门窗设计WindowsDesign V9.lnk")
+            MyShortcut.TargetPath = targetDir & "WindowsDesign.exe"
+            MyShortcut.WorkingDirectory = targetDir
+            MyShortcut.WindowStyle = 1
+            MyShortcut.Description = ""
+            MyShortcut.IconLocation = targetDir & "WindowsDesign.exe"
+            MyShortcut.Save()
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, "安装提示")
