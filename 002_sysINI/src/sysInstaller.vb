@@ -39,7 +39,6 @@ Imports Microsoft.Win32
     End Sub
     '在安装之前检查
     Private Sub sysInstaller_BeforeInstall(ByVal sender As System.Object, ByVal e As System.Configuration.Install.InstallEventArgs) Handles MyBase.BeforeInstall
-        Dim targetDir As String = Me.Context.Parameters("targetDir")
         ' Only a warning: installation continues even when no supported Excel is found.
         If hasExcel() = False Then
             MsgBox("本机未安装Excel2003、2007或2010!安装后将不能正常运行本软件!", MsgBoxStyle.Exclamation, "安装提示")
