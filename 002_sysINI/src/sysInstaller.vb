@@ -410,8 +410,7 @@ Imports Microsoft.Win32
         Dim regKey As Microsoft.Win32.RegistryKey
         regKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Office\11.0\Excel\InstallRoot", False)
         If regKey IsNot Nothing Then
-            Dim officeVn As String = regKey.GetValue("Path")
-            Return officeVn
+            Return regKey.GetValue("Path")
         Else
             Return ""
         End If
@@ -420,8 +419,7 @@ Imports Microsoft.Win32
         Dim regKey As Microsoft.Win32.RegistryKey
         regKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Office\12.0\Excel\InstallRoot", False)
         If regKey IsNot Nothing Then
-            Dim officeVn As String = regKey.GetValue("Path")
-            Return officeVn
+            Return regKey.GetValue("Path")
         Else
             Return ""
         End If
@@ -430,8 +428,7 @@ Imports Microsoft.Win32
         Dim regKey As Microsoft.Win32.RegistryKey
         regKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Office\14.0\Excel\InstallRoot", False)
         If regKey IsNot Nothing Then
-            Dim officeVn As String = regKey.GetValue("Path")
-            Return officeVn
+            Return regKey.GetValue("Path")
         Else
             Return ""
         End If
