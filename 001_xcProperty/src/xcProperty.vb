@@ -301,11 +301,11 @@ End Class
                 End If
             Next
             orderedProperties.Sort()
-            Dim propertyNames As New ArrayList
+            Dim propertyNames As New List(Of String)
             For Each pop As PropertyOrderPair In orderedProperties
                 propertyNames.Add(pop.Name)
             Next
-            Return pdc.Sort(CType(propertyNames.ToArray(GetType(String)), String()))
+            Return pdc.Sort(propertyNames.ToArray())
         End Function
     End Class
     Partial Public Class PropertyOrderPair
