@@ -293,7 +293,7 @@ End Class
         ''' </summary>
         Public Overloads Overrides Function GetProperties(ByVal context As ITypeDescriptorContext, ByVal value As Object, ByVal attributes() As Attribute) As PropertyDescriptorCollection
             Dim pdc As PropertyDescriptorCollection = TypeDescriptor.GetProperties(value, attributes)
-            Dim orderedProperties As New ArrayList
+            Dim orderedProperties As New List(Of PropertyOrderPair)
             For Each pd As PropertyDescriptor In pdc
                 Dim orderAttribute As PropertyOrderAttribute = pd.Attributes(GetType(PropertyOrderAttribute))
                 If orderAttribute IsNot Nothing Then
